@@ -885,7 +885,7 @@ Public Class Connect
                           getResourceString("IDS_ABOUT_DESCRIPTION"),
                           osVersionStr,
                           archString,
-                          System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo.ProductVersion.ToString(),
+                          System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo.ProductVersion,
                           officeHostString,
                           officeVersionString),
                           getResourceString("IDS_ABOUT_BUTTON_LABEL") + "...",

@@ -1,0 +1,59 @@
+Imports Xunit
+
+' Jobs 7 to 9 and 11: the signing product found in the registry, its settings and profiles, About, errors
+Public Class ProductTests
+
+    <Theory>
+    <InlineData("OnActionSign", "sign")>
+    <InlineData("OnActionSignAndTimestamp", "sign and timestamp")>
+    <InlineData("OnActionTimestamp", "timestamp")>
+    <InlineData("OnActionCertify", "certify")>
+    <InlineData("OnActionCertifyAndTimestamp", "certify and timestamp")>
+    Sub EachOperationStartsTheProductWithItsDigitAndThePdf(onAction As String, operation As String)
+        Assert.Equal("Jalrivel Essential: " & operation & " " & SaveThrough("Essential", onAction).Last() & " (a PDF)", Reported())
+    End Sub
+
+    <Theory>
+    <InlineData("Executive", "Jalrivel Executive: sign {0} (a PDF)")>
+    <InlineData("Essential", "Jalrivel Essential: sign {0} (a PDF)")>
+    <InlineData("Reader", "Jalrivel Reader: started with no document")>
+    Sub TheProductIsTheOneFoundInTheRegistry(product As String, report As String)
+        Assert.Equal(String.Format(report, SaveThrough(product, "OnActionSign").Last()), Reported())
+    End Sub
+
+    <Fact>
+    Sub WithoutAJalrivelKeyTheStartFailsUnderIdsError()
+        Dim dialogs As List(Of String) = SaveThrough(Nothing, "OnActionSign")
+        Assert.StartsWith("Error: ", dialogs(1))
+        Assert.True(IO.File.Exists(dialogs.Last()))
+        Assert.Null(GetType(Connect).GetField("g_sJalrivelDirectory", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(LastAddIn))
+    End Sub
+
+    Private LastAddIn As Connect
+
+    ' Saves Report.docx as a PDF through the button, with the product installed; the dialogs seen, then the PDF
+    Function SaveThrough(product As String, onAction As String) As List(Of String)
+        LastAddIn = Load("Word", product:=product)
+        Dim pdf As String = IO.Path.Combine(Documents, "Signed.pdf")
+        Dim dialogs As List(Of String) = Answering(Sub() Click(LastAddIn, onAction), pdf, "OK")
+        dialogs.Add(pdf)
+        Return dialogs
+    End Function
+
+    <Theory>
+    <InlineData("OnActionSettings", "preferences")>
+    <InlineData("OnActionProfiles", "profiles")>
+    Sub SettingsAndProfilesOpenTheProductsEntriesThroughRunDll32(onAction As String, entry As String)
+        Click(Load("Word"), onAction)
+        Assert.Equal("TelvoviaUI: opened its " & entry & " from " & ProductFolder, Reported())
+    End Sub
+
+    <Fact>
+    Sub AboutShowsTheAddInTheOsAndTheHost()
+        Dim addIn As Connect = Load("PowerPoint")
+        Dim about As String = Answering(Sub() Click(addIn, "OnActionAbout"), "OK").Single()
+        Assert.StartsWith("About...: FenmeRa" & vbNewLine & "Version ", about)
+        Assert.EndsWith("Operating system: " & Environment.OSVersion.VersionString & " (x64)" & vbNewLine & "Office: PowerPoint  (x64)", about)
+    End Sub
+
+End Class
