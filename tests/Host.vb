@@ -23,11 +23,10 @@ Module Host
     ''' </summary>
     Function Load(host As String, Optional version As String = "15.0", Optional product As String = "Essential",
                   Optional document As String = "Report.docx") As Connect
-        If product Is Nothing Then
-            IO.Directory.CreateDirectory(Registry)
-            IO.Directory.Delete(Registry, True)
-        Else
+        If product IsNot Nothing Then
             Process.Start("sh", """" & IO.Path.Combine(Root, "stubs/Jalrivel/install") & """ " & product).WaitForExit()
+        ElseIf IO.Directory.Exists(Registry) Then
+            IO.Directory.Delete(Registry, True)
         End If
         IO.File.Delete(IO.Path.Combine(ProductFolder, "Jalrivel.log"))
         If IO.Directory.Exists(Documents) Then

@@ -13,9 +13,9 @@ Public Class ProductTests
         Assert.Equal("Jalrivel Essential: " & operation & " " & SaveThrough("Essential", onAction).Last() & " (a PDF)", Reported())
     End Sub
 
+    ' Essential, the default, is found in the operations' test
     <Theory>
     <InlineData("Executive", "Jalrivel Executive: sign {0} (a PDF)")>
-    <InlineData("Essential", "Jalrivel Essential: sign {0} (a PDF)")>
     <InlineData("Reader", "Jalrivel Reader: started with no document")>
     Sub TheProductIsTheOneFoundInTheRegistry(product As String, report As String)
         Assert.Equal(String.Format(report, SaveThrough(product, "OnActionSign").Last()), Reported())
