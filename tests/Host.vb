@@ -9,6 +9,8 @@ Module Host
     ReadOnly Root As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
     ReadOnly Registry As String = IO.Path.Combine(IO.Path.GetTempPath(), "FenmeRa.Tests.registry")
     ReadOnly Property ProductFolder As String = IO.Path.Combine(Root, "stubs/Jalrivel/bin/Debug/net48")
+    ' Where the product's stand-in writes what it was asked
+    ReadOnly Property ProductLog As String = IO.Path.Combine(ProductFolder, "Jalrivel.log")
     ReadOnly Property Documents As String = IO.Path.Combine(IO.Path.GetTempPath(), "FenmeRa.Tests")
 
     Sub New()
@@ -28,7 +30,7 @@ Module Host
         ElseIf IO.Directory.Exists(Registry) Then
             IO.Directory.Delete(Registry, True)
         End If
-        IO.File.Delete(IO.Path.Combine(ProductFolder, "Jalrivel.log"))
+        IO.File.Delete(ProductLog)
         If IO.Directory.Exists(Documents) Then
             IO.Directory.Delete(Documents, True)
         End If
@@ -88,10 +90,9 @@ Module Host
 
     ' The line that the product's stand-in wrote, once it has (it runs as a process of its own)
     Function Reported() As String
-        Dim log As String = IO.Path.Combine(ProductFolder, "Jalrivel.log")
         For i As Integer = 1 To 100
-            If IO.File.Exists(log) Then
-                Return IO.File.ReadAllText(log).Trim()
+            If IO.File.Exists(ProductLog) Then
+                Return IO.File.ReadAllText(ProductLog).Trim()
             End If
             Threading.Thread.Sleep(100)
         Next

@@ -21,7 +21,7 @@ Public Class SaveAsPdfTests
         Assert.Single(Answering(Sub() Click(addIn, "OnActionSign"), "Cancel"))
         Threading.Thread.Sleep(1000)
         Assert.False(IO.File.Exists(IO.Path.Combine(Documents, "Report.pdf")))
-        Assert.False(IO.File.Exists(IO.Path.Combine(ProductFolder, "Jalrivel.log")))
+        Assert.False(IO.File.Exists(ProductLog))
     End Sub
 
     <Fact>

@@ -32,14 +32,14 @@ Namespace OfficeStandIn
         End Property
 
         Protected Sub WritePdf(pdfPath As String)
-            PdfWriter.Write(pdfPath, FullName)
+            PdfWriter.Write(pdfPath, Name)
         End Sub
     End Class
 
     Friend Module PdfWriter
 
-        Sub Write(pdfPath As String, sourcePath As String)
-            Dim text As String = "Exported from " & System.IO.Path.GetFileName(sourcePath)
+        Sub Write(pdfPath As String, sourceName As String)
+            Dim text As String = "Exported from " & sourceName
             text = text.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)")
             Dim content As String = "BT /F1 14 Tf 72 720 Td (" & text & ") Tj ET"
             Dim objects As String() = {
