@@ -239,17 +239,20 @@ Public Class Connect
             ' If a known product key cannot be opened, the whole search ends with Nothing
             ' instead of moving on to the next product.
             If regJalrivelApp Is Nothing Then
+                regJalrivelFamily.Close()
                 Return Nothing
             End If
             regJalrivelProductsFound = regJalrivelApp.GetSubKeyNames()
             ' A product key with no subkeys also ends the search with Nothing.
             If regJalrivelProductsFound Is Nothing OrElse regJalrivelProductsFound.Length = 0 Then
+                regJalrivelApp.Close()
+                regJalrivelFamily.Close()
                 Return Nothing
             End If
             ' Only the first subkey under the product is read, and its Install\Directory value
-            ' is used as the install folder.
+            ' is used as the install folder. Without an Install key the search moves on.
             regJalrivelAppInfo = regJalrivelApp.OpenSubKey(regJalrivelProductsFound.GetValue(0) + "\Install", False)
-            regJalrivelProduct = regJalrivelAppInfo.GetValue("Directory", Nothing, Microsoft.Win32.RegistryValueOptions.None)
+            regJalrivelProduct = regJalrivelAppInfo?.GetValue("Directory", Nothing, Microsoft.Win32.RegistryValueOptions.None)
             If Not regJalrivelApp Is Nothing Then
                 regJalrivelApp.Close()
                 regJalrivelApp = Nothing
@@ -405,6 +408,8 @@ Public Class Connect
                         Exit Select
                 End Select
             Catch ex As System.Exception
+                ' No PDF was written, so the handlers must not start the signing product
+                g_sDocFullPath = Nothing
                 MessageBox.Show(ex.Message, getResourceString("IDS_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End Try
         Else
@@ -607,7 +612,7 @@ Public Class Connect
             g_jalrivelSaveFileDialog.FileName = strFilePath + ".pdf"
 
             ' g_sDocFullPath is the hand-off to the OnAction handlers. It is set on OK before
-            ' exporting and set to Nothing on cancel so the handlers stop.
+            ' exporting and set to Nothing on cancel or a failed export so the handlers stop.
             If DialogResult.OK = g_jalrivelSaveFileDialog.ShowDialog() Then
                 Dim strInValidCharactersFileName As New String(System.IO.Path.GetInvalidFileNameChars())
                 Dim strInValidCharactersPath As New String(System.IO.Path.GetInvalidPathChars())
@@ -747,8 +752,8 @@ Public Class Connect
         If control.Id = "JalrivelSaveAsPDFButton" Then
             saveAsPdfMain()
 
-            ' saveAsPdfMain sets g_sDocFullPath to Nothing when the dialog is cancelled, and
-            ' that stops the handler before the signing product is started.
+            ' saveAsPdfMain sets g_sDocFullPath to Nothing when the dialog is cancelled or the
+            ' export fails, and that stops the handler before the signing product is started.
             If g_sDocFullPath Is Nothing Then
                 Return
             End If

@@ -20,13 +20,17 @@ Module Host
     End Sub
 
     ''' <summary>
-    ''' Installs the product's stand-in (none when product is Nothing), opens the document in the host's
-    ''' stand-in, creates the add-in by its ProgId and calls OnConnection and the ribbon's OnLoad.
+    ''' Installs the product's stand-in (none when product is Nothing; without its Install key when installKey
+    ''' is False, as an uninstall can leave it), opens the document in the host's stand-in, creates the add-in
+    ''' by its ProgId and calls OnConnection and the ribbon's OnLoad.
     ''' </summary>
     Function Load(host As String, Optional version As String = "15.0", Optional product As String = "Essential",
-                  Optional document As String = "Report.docx") As Connect
+                  Optional document As String = "Report.docx", Optional installKey As Boolean = True) As Connect
         If product IsNot Nothing Then
             Process.Start("sh", """" & IO.Path.Combine(Root, "stubs/Jalrivel/install") & """ " & product).WaitForExit()
+            If Not installKey Then
+                IO.Directory.Delete(IO.Path.Combine(Registry, "LocalMachine/software/wow6432node/jalrivel/jalrivel " & product.ToLower(), "1.0/install"), True)
+            End If
         ElseIf IO.Directory.Exists(Registry) Then
             IO.Directory.Delete(Registry, True)
         End If
@@ -72,7 +76,9 @@ Module Host
                         answer = "Save"
                     End If
                     Dim chosen As Control = buttons.FirstOrDefault(Function(b) b.Text = answer)
-                    DirectCast(If(chosen, buttons.First(Function(b) {"Cancel", "No", "OK"}.Contains(b.Text))), Button).PerformClick()
+                    Dim clicked As Button = DirectCast(If(chosen, buttons.First(Function(b) {"Cancel", "No", "OK"}.Contains(b.Text))), Button)
+                    ' Later, so that a dialog that the click opens is answered in turn
+                    form.BeginInvoke(New MethodInvoker(AddressOf clicked.PerformClick))
                 Next
             End Sub
         timer.Start()

@@ -21,9 +21,12 @@ Public Class ProductTests
         Assert.Equal(String.Format(report, SaveThrough(product, "OnActionSign").Last()), Reported())
     End Sub
 
-    <Fact>
-    Sub WithoutAJalrivelKeyTheStartFailsUnderIdsError()
-        Dim dialogs As List(Of String) = SaveThrough(Nothing, "OnActionSign")
+    ' No install folder: no Jalrivel key, or a product whose only version key has no Install key
+    <Theory>
+    <InlineData(Nothing, True)>
+    <InlineData("Essential", False)>
+    Sub WithoutAnInstallFolderTheStartFailsUnderIdsError(product As String, installKey As Boolean)
+        Dim dialogs As List(Of String) = SaveThrough(product, "OnActionSign", installKey)
         Assert.StartsWith("Error: ", dialogs(1))
         Assert.True(IO.File.Exists(dialogs.Last()))
         Assert.Null(GetType(Connect).GetField("g_sJalrivelDirectory", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(LastAddIn))
@@ -32,8 +35,8 @@ Public Class ProductTests
     Private LastAddIn As Connect
 
     ' Saves Report.docx as a PDF through the button, with the product installed; the dialogs seen, then the PDF
-    Function SaveThrough(product As String, onAction As String) As List(Of String)
-        LastAddIn = Load("Word", product:=product)
+    Function SaveThrough(product As String, onAction As String, Optional installKey As Boolean = True) As List(Of String)
+        LastAddIn = Load("Word", product:=product, installKey:=installKey)
         Dim pdf As String = IO.Path.Combine(Documents, "Signed.pdf")
         Dim dialogs As List(Of String) = Answering(Sub() Click(LastAddIn, onAction), pdf, "OK")
         dialogs.Add(pdf)

@@ -25,6 +25,18 @@ Public Class SaveAsPdfTests
     End Sub
 
     <Fact>
+    Sub AFailedExportShowsItsErrorAndStartsNothing()
+        Dim addIn As Connect = Load("Word")
+        Dim pdf As String = IO.Path.Combine(Documents, "Report.pdf")
+        ' The PDF is open in another program, which keeps it from being written
+        Using IO.File.Create(pdf)
+            Assert.StartsWith("Error: Sharing violation", Answering(Sub() Click(addIn, "OnActionSign"), pdf, "OK", "OK").Last())
+        End Using
+        Threading.Thread.Sleep(1000)
+        Assert.False(IO.File.Exists(ProductLog))
+    End Sub
+
+    <Fact>
     Sub Office2007WithoutTheAddInAsksToDownloadIt()
         Dim addIn As Connect = Load("Word", "12.0")
         Dim expected As String = If(My.Computer.Network.IsAvailable,
