@@ -145,7 +145,7 @@ Public Class Connect
     ''' <summary>
     ''' The product used when no install directory was found in the registry.
     ''' </summary>
-    Dim g_sJalrivelAppFound As JalrivelProduct = JalrivelProduct.JALRIVEL_ESSENTIAL
+    Dim g_jalrivelAppFound As JalrivelProduct = JalrivelProduct.JALRIVEL_ESSENTIAL
 
     Dim g_systemLocale As JalrivelLanguages = JalrivelLanguages.NONE
     Dim g_resourceCulture As System.Globalization.CultureInfo
@@ -204,7 +204,7 @@ Public Class Connect
 
     Function getJalrivelProductDirectory() As String
         Dim regJalrivelFamily As Microsoft.Win32.RegistryKey = Nothing
-        Dim regJalrivelProduct As String = Nothing
+        Dim sProductDirectory As String = Nothing
         Dim iProductFound As Integer = -1
         ' On a 64-bit OS this reads the 32-bit registry view under Wow6432Node.
         If System.Environment.Is64BitOperatingSystem Then
@@ -216,9 +216,9 @@ Public Class Connect
             Return Nothing
         End If
         ' Subkeys are visited in the order the registry returns them. The first known product
-        ' that yields an Install directory wins and decides g_sJalrivelAppFound.
+        ' that yields an Install directory wins and decides g_jalrivelAppFound.
         For Each sAppName As String In regJalrivelFamily.GetSubKeyNames()
-            Dim regJalrivelProductsFound As String() = Nothing
+            Dim sProductVersions As String() = Nothing
             Dim regJalrivelApp As Microsoft.Win32.RegistryKey = Nothing
             Dim regJalrivelAppInfo As Microsoft.Win32.RegistryKey = Nothing
             If JALRIVEL_EXECUTIVE_NAME = sAppName Then
@@ -242,17 +242,17 @@ Public Class Connect
                 regJalrivelFamily.Close()
                 Return Nothing
             End If
-            regJalrivelProductsFound = regJalrivelApp.GetSubKeyNames()
+            sProductVersions = regJalrivelApp.GetSubKeyNames()
             ' A product key with no subkeys also ends the search with Nothing.
-            If regJalrivelProductsFound Is Nothing OrElse regJalrivelProductsFound.Length = 0 Then
+            If sProductVersions Is Nothing OrElse sProductVersions.Length = 0 Then
                 regJalrivelApp.Close()
                 regJalrivelFamily.Close()
                 Return Nothing
             End If
             ' Only the first subkey under the product is read, and its Install\Directory value
             ' is used as the install folder. Without an Install key the search moves on.
-            regJalrivelAppInfo = regJalrivelApp.OpenSubKey(regJalrivelProductsFound.GetValue(0) + "\Install", False)
-            regJalrivelProduct = regJalrivelAppInfo?.GetValue("Directory", Nothing, Microsoft.Win32.RegistryValueOptions.None)
+            regJalrivelAppInfo = regJalrivelApp.OpenSubKey(sProductVersions.GetValue(0) + "\Install", False)
+            sProductDirectory = regJalrivelAppInfo?.GetValue("Directory", Nothing, Microsoft.Win32.RegistryValueOptions.None)
             If Not regJalrivelApp Is Nothing Then
                 regJalrivelApp.Close()
                 regJalrivelApp = Nothing
@@ -261,10 +261,10 @@ Public Class Connect
                 regJalrivelAppInfo.Close()
                 regJalrivelAppInfo = Nothing
             End If
-            If Not regJalrivelProductsFound Is Nothing Then
-                regJalrivelProductsFound = Nothing
+            If Not sProductVersions Is Nothing Then
+                sProductVersions = Nothing
             End If
-            If Not regJalrivelProduct Is Nothing Then
+            If Not sProductDirectory Is Nothing Then
                 Exit For
             End If
         Next
@@ -272,23 +272,23 @@ Public Class Connect
             regJalrivelFamily.Close()
             regJalrivelFamily = Nothing
         End If
-        ' g_sJalrivelAppFound changes only when a directory was found. Otherwise it keeps its
+        ' g_jalrivelAppFound changes only when a directory was found. Otherwise it keeps its
         ' previous value, which is Essential by default.
-        If regJalrivelProduct Is Nothing Then
+        If sProductDirectory Is Nothing Then
             Return Nothing
         Else
             ' Set the Jalrivel product we want to launch
             Select Case iProductFound
                 Case 1
-                    g_sJalrivelAppFound = JalrivelProduct.JALRIVEL_EXECUTIVE
+                    g_jalrivelAppFound = JalrivelProduct.JALRIVEL_EXECUTIVE
                 Case 2
-                    g_sJalrivelAppFound = JalrivelProduct.JALRIVEL_ESSENTIAL
+                    g_jalrivelAppFound = JalrivelProduct.JALRIVEL_ESSENTIAL
                 Case 3
-                    g_sJalrivelAppFound = JalrivelProduct.JALRIVEL_READER
+                    g_jalrivelAppFound = JalrivelProduct.JALRIVEL_READER
                 Case Else
-                    g_sJalrivelAppFound = JalrivelProduct.NONE
+                    g_jalrivelAppFound = JalrivelProduct.NONE
             End Select
-            Return regJalrivelProduct
+            Return sProductDirectory
         End If
     End Function
 
@@ -540,7 +540,7 @@ Public Class Connect
         End Select
 
         ' Both results are cached for the session. g_sJalrivelDirectory and
-        ' g_sJalrivelAppFound feed every signing, settings and profiles button.
+        ' g_jalrivelAppFound feed every signing, settings and profiles button.
         g_bHasInternetConnection = hasInternetConnection()
         g_sJalrivelDirectory = getJalrivelProductDirectory()
 
@@ -757,7 +757,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.SAVE_AS_PDF, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.SAVE_AS_PDF, g_sDocFullPath)
         End If
     End Sub
 
@@ -768,7 +768,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.SIGN_DOCUMENT, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.SIGN_DOCUMENT, g_sDocFullPath)
         End If
     End Sub
 
@@ -779,7 +779,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.SIGN_AND_TIMESTAMP_DOCUMENT, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.SIGN_AND_TIMESTAMP_DOCUMENT, g_sDocFullPath)
         End If
     End Sub
 
@@ -790,7 +790,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.TIMESTAMP_DOCUMENT, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.TIMESTAMP_DOCUMENT, g_sDocFullPath)
         End If
     End Sub
 
@@ -801,7 +801,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.CERTIFY_DOCUMENT, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.CERTIFY_DOCUMENT, g_sDocFullPath)
         End If
     End Sub
 
@@ -812,7 +812,7 @@ Public Class Connect
             If g_sDocFullPath Is Nothing Then
                 Return
             End If
-            runApplicationWithParameters(g_sJalrivelAppFound, JalrivelOperation.CERTIFY_AND_TIMESTAMP_DOCUMENT, g_sDocFullPath)
+            runApplicationWithParameters(g_jalrivelAppFound, JalrivelOperation.CERTIFY_AND_TIMESTAMP_DOCUMENT, g_sDocFullPath)
         End If
     End Sub
 
