@@ -382,28 +382,28 @@ Public Class Connect
     End Sub
 
     ''' <summary>
-    ''' pwFolderName holds the full PDF file path chosen in the save dialog. This uses the
+    ''' sPdfFilePath is the full PDF file path chosen in the save dialog. This uses the
     ''' document that saveAsPdfMain stored for the current host, so it must run after that.
     ''' </summary>
-    Sub saveAsPdfFromCurrentFile(pwFolderName As String)
-        If String.IsNullOrEmpty(pwFolderName) = False Then
+    Sub saveAsPdfFromCurrentFile(sPdfFilePath As String)
+        If String.IsNullOrEmpty(sPdfFilePath) = False Then
             Try
                 Select Case g_currentApplication
                     Case OfficeApps.WORD
-                        g_jalrivelWordCurrentDocument.SaveAs(pwFolderName, Word.WdSaveFormat.wdFormatPDF)
+                        g_jalrivelWordCurrentDocument.SaveAs(sPdfFilePath, Word.WdSaveFormat.wdFormatPDF)
                         Exit Select
                     Case OfficeApps.EXCEL
                         ' IgnorePrintAreas exports whole sheets even when print areas are
                         ' defined.
                         g_jalrivelExcelCurrentDocument.ExportAsFixedFormat(Type:=Excel.XlFixedFormatType.xlTypePDF,
-                                Filename:=pwFolderName,
+                                Filename:=sPdfFilePath,
                                 Quality:=Excel.XlFixedFormatQuality.xlQualityStandard,
                                 IncludeDocProperties:=True,
                                 IgnorePrintAreas:=True,
                                 OpenAfterPublish:=False)
                         Exit Select
                     Case OfficeApps.POWERPOINT
-                        g_jalrivelPowerPointCurrentDocument.SaveAs(FileName:=pwFolderName,
+                        g_jalrivelPowerPointCurrentDocument.SaveAs(FileName:=sPdfFilePath,
                                             FileFormat:=PowerPoint.PpSaveAsFileType.ppSaveAsPDF)
                         Exit Select
                 End Select
@@ -564,7 +564,7 @@ Public Class Connect
 
     Sub saveAsPdfMain()
 
-        Dim strFilePath As String = "Document"
+        Dim strFileName As String = "Document"
         Dim strInitialDir As String = ""
         Dim iPos As Integer = -1
 
@@ -575,7 +575,7 @@ Public Class Connect
             Select Case g_currentApplication
                 Case OfficeApps.WORD
                     g_jalrivelWordCurrentDocument = g_appWord.ActiveDocument
-                    strFilePath = g_jalrivelWordCurrentDocument.Name
+                    strFileName = g_jalrivelWordCurrentDocument.Name
                     ' Keeps the first InStrRev characters, which is the folder with its
                     ' trailing backslash: "C:\Docs\a.docx" gives "C:\Docs\". A document that
                     ' was never saved has no backslash in FullName, so the initial directory
@@ -584,22 +584,22 @@ Public Class Connect
                     Exit Select
                 Case OfficeApps.EXCEL
                     g_jalrivelExcelCurrentDocument = g_appExcel.ActiveWorkbook
-                    strFilePath = g_jalrivelExcelCurrentDocument.Name
+                    strFileName = g_jalrivelExcelCurrentDocument.Name
                     strInitialDir = Mid(g_jalrivelExcelCurrentDocument.FullName, 1, Len(g_jalrivelExcelCurrentDocument.FullName) - (Len(g_jalrivelExcelCurrentDocument.FullName) - InStrRev(g_jalrivelExcelCurrentDocument.FullName, "\", -1, vbTextCompare)))
                     Exit Select
                 Case OfficeApps.POWERPOINT
                     g_jalrivelPowerPointCurrentDocument = g_appPowerPoint.ActivePresentation
-                    strFilePath = g_jalrivelPowerPointCurrentDocument.Name
+                    strFileName = g_jalrivelPowerPointCurrentDocument.Name
                     strInitialDir = Mid(g_jalrivelPowerPointCurrentDocument.FullName, 1, Len(g_jalrivelPowerPointCurrentDocument.FullName) - (Len(g_jalrivelPowerPointCurrentDocument.FullName) - InStrRev(g_jalrivelPowerPointCurrentDocument.FullName, "\", -1, vbTextCompare)))
                     Exit Select
             End Select
 
-            iPos = InStrRev(strFilePath, ".")
+            iPos = InStrRev(strFileName, ".")
             If iPos <> Nothing Then
                 ' InStrRev gives 0 when there is no dot, and Nothing is 0 for an Integer, so
                 ' only a name with an extension is cut. Left keeps iPos - 1 characters: for
                 ' "Report.docx" iPos is 7 and the result is "Report".
-                strFilePath = Left(strFilePath, Len(strFilePath) - (Len(strFilePath) - iPos) - 1)
+                strFileName = Left(strFileName, Len(strFileName) - (Len(strFileName) - iPos) - 1)
             End If
 
             g_jalrivelSaveFileDialog.InitialDirectory = strInitialDir
@@ -609,7 +609,7 @@ Public Class Connect
             ' RestoreDirectory puts back the process current directory after the dialog
             ' closes, so browsing does not change the host's working folder.
             g_jalrivelSaveFileDialog.RestoreDirectory = True
-            g_jalrivelSaveFileDialog.FileName = strFilePath + ".pdf"
+            g_jalrivelSaveFileDialog.FileName = strFileName + ".pdf"
 
             ' g_sDocFullPath is the hand-off to the OnAction handlers. It is set on OK before
             ' exporting and set to Nothing on cancel or a failed export so the handlers stop.
