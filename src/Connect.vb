@@ -547,19 +547,19 @@ Public Class Connect
     End Sub
 
     Function getResourceString(ByVal iStringId) As String
-        Dim iStringValue As String
+        Dim sStringValue As String
         ' Before OnLoad sets the locale, NONE falls back to the English table. When
         ' g_resourceCulture is Nothing, ResourceManager looks up the current UI culture. An
         ' unknown id returns Nothing.
         Select Case g_systemLocale
             Case JalrivelLanguages.ENGLISH
-                iStringValue = My.Resources.en_US.ResourceManager.GetString(iStringId, g_resourceCulture)
+                sStringValue = My.Resources.en_US.ResourceManager.GetString(iStringId, g_resourceCulture)
             Case JalrivelLanguages.FRENCH
-                iStringValue = My.Resources.fr_FR.ResourceManager.GetString(iStringId, g_resourceCulture)
+                sStringValue = My.Resources.fr_FR.ResourceManager.GetString(iStringId, g_resourceCulture)
             Case Else
-                iStringValue = My.Resources.en_US.ResourceManager.GetString(iStringId, g_resourceCulture)
+                sStringValue = My.Resources.en_US.ResourceManager.GetString(iStringId, g_resourceCulture)
         End Select
-        Return iStringValue
+        Return sStringValue
     End Function
 
     Sub saveAsPdfMain()
@@ -835,8 +835,8 @@ Public Class Connect
             Dim osVersionStr As String = Nothing
             ' Architecture
             Dim archString As String = Nothing
-            ' Office Version
-            Dim officeVersionString As String = Nothing
+            ' Office Architecture
+            Dim officeArchString As String = Nothing
             ' Office Host Application
             Dim officeHostString As String = Nothing
 
@@ -851,9 +851,9 @@ Public Class Connect
             ' The add-in runs inside the host process, so an 8-byte pointer means the Office
             ' host itself is 64-bit. archString above reflects the OS instead.
             If System.IntPtr.Size = 8 Then
-                officeVersionString = "x64"
+                officeArchString = "x64"
             Else
-                officeVersionString = "x86"
+                officeArchString = "x86"
             End If
 
             Select Case g_currentOffice
@@ -892,7 +892,7 @@ Public Class Connect
                           archString,
                           System.Diagnostics.Process.GetCurrentProcess.MainModule.FileVersionInfo.ProductVersion,
                           officeHostString,
-                          officeVersionString),
+                          officeArchString),
                           getResourceString("IDS_ABOUT_BUTTON_LABEL") + "...",
                           MessageBoxButtons.OK,
                           MessageBoxIcon.Information)
