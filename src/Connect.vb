@@ -614,10 +614,6 @@ Public Class Connect
             ' g_sDocFullPath is the hand-off to the OnAction handlers. It is set on OK before
             ' exporting and set to Nothing on cancel or a failed export so the handlers stop.
             If DialogResult.OK = g_jalrivelSaveFileDialog.ShowDialog() Then
-                Dim strInValidCharactersFileName As New String(System.IO.Path.GetInvalidFileNameChars())
-                Dim strInValidCharactersPath As New String(System.IO.Path.GetInvalidPathChars())
-                Dim objInvalidChars As New String(CStr(strInValidCharactersFileName & strInValidCharactersPath))
-
                 g_sDocFullPath = g_jalrivelSaveFileDialog.FileName
 
                 ' Export the document to PDF
